@@ -12,13 +12,19 @@ Public Class ConfigurationSettings
     Private Shared Resolution As String
     Private Shared mMainForm As Windows.Forms.Form
 
-    Public Enum ModeEn
-        ModeClippers = 0
-        ModeShaver = 1
+    Public Enum Modes
+        Clipper = 0
+        Shaver = 1
+    End Enum
+
+    Public Enum Vibrates
+        Disabled = 0
+        Follow = 1
+        Inverse = 2
     End Enum
 
 
-    Private Shared mMode As Integer = ModeEn.ModeClippers
+    Private Shared mMode As Integer = Modes.Clipper
     Public Shared Property Mode() As Integer
         Get
             Return mMode
@@ -246,7 +252,7 @@ Public Class ConfigurationSettings
     Private Shared Function GetConfigFile() As String
         Dim ExecutableName As String = Assembly.GetExecutingAssembly.GetName.Name
         ' For an assembly named GClippers this gives GClippers.config in the program's folder.
-        Dim ExecutableDir As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase)
+        Dim ExecutableDir As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
         Dim ConfigFile As String = Path.Combine(ExecutableDir, ExecutableName & ".config")
         Return ConfigFile
     End Function
@@ -316,14 +322,15 @@ Public Class ConfigurationSettings
         Try
             mMainForm = MainForm
 
-            ' Screen class comes from the form size. 240x320 gives QVGA and 480x640 gives VGA.
+            ' Screen class comes from the client size, since a desktop window's frame adds to the
+            ' form size. 240 wide gives QVGA and 480x640 gives VGA.
             ' Landscape 320x240 matches neither test, so Resolution keeps its previous value, or
             ' Nothing, and the image getters fall back to the m fields.
-            If (MainForm.Width = 240 Or MainForm.Height = 320) Then
+            If (MainForm.ClientSize.Width = 240 Or MainForm.ClientSize.Height = 320) Then
                 Resolution = "QVGA"
             End If
 
-            If (MainForm.Width > 240 And MainForm.Height > 320) Then
+            If (MainForm.ClientSize.Width > 240 And MainForm.ClientSize.Height > 320) Then
                 Resolution = "VGA"
             End If
 
@@ -333,6 +340,10 @@ Public Class ConfigurationSettings
                 Save(ConfigFile)
             End If
 
+            ' Each load starts a fresh collection, even when the file cannot be read. Entries added
+            ' by GetValue or SetItemText since the last load are dropped.
+            AppSettings = New NameValueCollection
+
             Doc = New System.Xml.XmlDocument()
             ' With no resolver, Load does not fetch external DTDs or entities.
             Doc.XmlResolver = Nothing
@@ -340,10 +351,6 @@ Public Class ConfigurationSettings
             NodeList = Doc.GetElementsByTagName("appSettings")
 
             ConfigChanged = True
-
-            ' Each load starts a fresh collection. Entries added by GetValue or SetItemText since
-            ' the last load are dropped.
-            AppSettings = New NameValueCollection
 
             For Each NodeIndex In NodeList
                 For Each NodeChildIndex In NodeIndex.ChildNodes
@@ -421,14 +428,15 @@ Public Class ConfigurationSettings
                 Next
             Next
         Catch ex As Exception
-            ' Deleting the file makes the next LoadConfig rewrite it from the values in memory.
-            ' Settings applied before the failure stay in effect.
+            ' The file is deleted and written again from the values in memory. Settings applied
+            ' before the failure stay in effect.
             Try
                 If (File.Exists(ConfigFile)) Then
                     File.Delete(ConfigFile)
                 End If
             Catch
             End Try
+            Save(ConfigFile)
 
         End Try
 

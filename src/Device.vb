@@ -230,13 +230,12 @@ Public Class Device
             MyTimerState = TimerState.VibrateOn
             xxx.SetLedStatus(LEDNo, LED.LEDStatus.ON)
             VibrateCount -= 1
-            ' Each callback stops the timer first, so the period never repeats. Every phase fires
-            ' exactly once.
-            timer_Vibrate.Change(VibrateOnDurationMS, VibrateOnDurationMS)
+            ' Each phase is armed to fire exactly once, with no period.
+            timer_Vibrate.Change(VibrateOnDurationMS, Timeout.Infinite)
         Else
             xxx.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
             MyTimerState = TimerState.VibrateOff
-            timer_Vibrate.Change(VibrateOffDurationMS, VibrateOffDurationMS)
+            timer_Vibrate.Change(VibrateOffDurationMS, Timeout.Infinite)
         End If
         xxx = Nothing
 

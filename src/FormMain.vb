@@ -22,7 +22,7 @@ Public Class FormMain
     Dim MyTimer As System.Threading.Timer = Nothing
     Private img1 As Image
     Private img2 As Image
-    Private appPath As String = System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase)
+    Private appPath As String = System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetExecutingAssembly.Location)
     Dim StopFlag As Boolean = True
     Public Delegate Sub InvalidateDelegate(ByVal rc As System.Drawing.Rectangle)
     Dim objDelegate As InvalidateDelegate
@@ -57,19 +57,31 @@ Public Class FormMain
         If ConfigurationSettings.Mode = ConfigurationSettings.Modes.Clipper Then
             FilePath = System.IO.Path.Combine(appPath, ConfigurationSettings.ClipperImage1)
             Dim FilePath2 As String = System.IO.Path.Combine(appPath, ConfigurationSettings.ClipperImage2)
-            img1 = New Bitmap(FilePath)
-            img2 = New Bitmap(FilePath2)
+            img1 = New Bitmap(FilePath.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
+            img2 = New Bitmap(FilePath2.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
         Else
             FilePath = System.IO.Path.Combine(appPath, ConfigurationSettings.ShaverImage1)
             ' img2 is left as it was, and Paint keeps AltImgToggle False in shaver mode so img2 is
             ' never drawn.
-            img1 = New Bitmap(FilePath)
+            img1 = New Bitmap(FilePath.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
         End If
         CalcImgeRects()
         If (FullRedraw) Then
             PictureInvalidate(Me.ClientRectangle)
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Centres each picture in the client area. img2 stays Nothing in shaver mode until a clipper
+    ''' picture has been loaded, and then shares img1's place.
+    ''' </summary>
+    Private Sub CalcImgeRects()
+        Img1Rect = New Rectangle((Me.ClientSize.Width - img1.Width) \ 2, (Me.ClientSize.Height - img1.Height) \ 2, img1.Width, img1.Height)
+        Img2Rect = Img1Rect
+        If img2 IsNot Nothing Then
+            Img2Rect = New Rectangle((Me.ClientSize.Width - img2.Width) \ 2, (Me.ClientSize.Height - img2.Height) \ 2, img2.Width, img2.Height)
+        End If
     End Sub
 
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -141,7 +153,6 @@ Public Class FormMain
         MyGSensor = Nothing
         Sounds.Dispose()
         MyTimer.Dispose()
-        Application.Exit()
 
     End Sub
 
@@ -178,7 +189,7 @@ Public Class FormMain
         Running = False
         Sounds.PlayStop()
 
-        mnuStartStop.Text = ConfigurationSettings.GetValue("mnuStartStop", "Start")
+        mnuStartStop.Text = ConfigurationSettings.GetValue("FormMain.mnuStartStop", "Start")
 
 
         AltImgToggle = False
@@ -451,7 +462,7 @@ Public Class FormMain
 
     Private Sub mnuStartStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStartStop.Click
         ' The current label decides the action, so the text must match the one StopClippers sets.
-        If (mnuStartStop.Text = ConfigurationSettings.GetValue("mnuStartStop", "Start")) Then
+        If (mnuStartStop.Text = ConfigurationSettings.GetValue("FormMain.mnuStartStop", "Start")) Then
             StartClippers()
         Else
             StopClippers()

@@ -153,7 +153,7 @@ Public Class PowerStuff
         Dim success As Boolean = PowerPolicyNotify(PPN_UNATTENDEDMODE, CInt(-1))
 
         'used to interupt the thread which is waiting for a power transition message
-        m_evtQuit = CreateEvent(0, True, False, Nothing)
+        m_evtQuit = CreateEvent(0, True, False, String.Empty)
 
         m_th = New Thread(AddressOf WaitThreadProc)
 

@@ -11,7 +11,7 @@ Public Class Sounds
     ''' </summary>
     Public Shared Sub LoadSounds()
 
-        Dim MyDir As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+        Dim MyDir As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
         Dim SoundFileCut As String = System.IO.Path.Combine(MyDir, ConfigurationSettings.SoundCut)
         Dim SoundFileNoCut As String = System.IO.Path.Combine(MyDir, ConfigurationSettings.SoundNoCut)
         Dim SoundFileSwitch As String = System.IO.Path.Combine(MyDir, ConfigurationSettings.SoundSwitch)

@@ -1,0 +1,16 @@
+Imports System.IO
+
+Public Class StartTests
+    Inherits Harness
+
+    <Test> Public Sub MainShowsTheClipperPictureInsideTheWindow()
+        StartMain()
+
+        Assert.That(File.Exists(ConfigFile), "the config file is written from the defaults")
+        Dim Rect As Rectangle = CType(GetField(Main, "Img1Rect"), Rectangle)
+        Assert.That(Main.ClientRectangle.Contains(Rect), Rect.ToString())
+        Assert.That(CType(GetField(Main, "img1"), Image).Width, [Is].EqualTo(240))
+        Assert.That(Painted(), [Is].EqualTo(PictureColour("clipmainqvga.jpg")))
+        Assert.That(Main.mnuSettings.Text & "|" & Main.mnuMenu.Text, [Is].EqualTo("Settings|Menu"))
+    End Sub
+End Class
