@@ -46,6 +46,15 @@ Public MustInherit Class Harness
         Return Main
     End Function
 
+    ''' <summary>Writes GClippers.config by hand, from key and value pairs.</summary>
+    Protected Shared Sub WriteConfig(ParamArray ByVal KeysAndValues() As String)
+        Dim Adds As New Text.StringBuilder
+        For i As Integer = 0 To KeysAndValues.Length - 1 Step 2
+            Adds.AppendFormat("<add key=""{0}"" value=""{1}"" />", KeysAndValues(i), KeysAndValues(i + 1))
+        Next
+        File.WriteAllText(ConfigFile, "<configuration><appSettings>" & Adds.ToString() & "</appSettings></configuration>")
+    End Sub
+
     Protected Shared Sub Tilt(ByVal Z As Double)
         File.WriteAllText(SensorFile, "0 0 " & Z.ToString(Globalization.CultureInfo.InvariantCulture))
     End Sub
