@@ -12,5 +12,8 @@ Public Class StartTests
         Assert.That(CType(GetField(Main, "img1"), Image).Width, [Is].EqualTo(240))
         Assert.That(Painted(), [Is].EqualTo(PictureColour("clipmainqvga.jpg")))
         Assert.That(Main.mnuSettings.Text & "|" & Main.mnuMenu.Text, [Is].EqualTo("Settings|Menu"))
+        For Each Player As String In {"SoundPlayerCut", "SoundPlayerNoCut", "MyClickSound"}
+            Assert.DoesNotThrow(AddressOf CType(GetField(GetType(Sounds), Player), Media.SoundPlayer).Load, Player)
+        Next
     End Sub
 End Class
