@@ -11,8 +11,6 @@
 #define WAIT_OBJECT_0 0
 #define WAIT_TIMEOUT 0x102
 #define WAIT_FAILED -1
-#define EVENT_PULSE 1
-#define EVENT_RESET 2
 #define EVENT_SET 3
 #define NLED_SETTINGS_INFO_ID 2
 #define D4 4

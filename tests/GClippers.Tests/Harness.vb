@@ -39,12 +39,11 @@ Public MustInherit Class Harness
     End Sub
 
     ''' <summary>Creates and shows the main form as Main does, through its default instance.</summary>
-    Protected Function StartMain() As FormMain
+    Protected Sub StartMain()
         Main = Global.GClippers.My.MyProject.Forms.FormMain
         Main.Show()
         Pump(100)
-        Return Main
-    End Function
+    End Sub
 
     ''' <summary>Writes GClippers.config by hand, from key and value pairs.</summary>
     Protected Shared Sub WriteConfig(ParamArray ByVal KeysAndValues() As String)
@@ -96,16 +95,17 @@ Public MustInherit Class Harness
         Return Target.GetType().GetField(Name, Flags).GetValue(Target)
     End Function
 
+    ' Each action is followed by a tenth of a second of the message loop, as a person's pace:
+    ' Mono's SoundPlayer frees twice when one sound is started again while it is starting.
+
     ''' <summary>Raises a control's event the way Windows Forms does, through its On… method.</summary>
     Protected Shared Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal Args As EventArgs)
         GetType(Control).GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, New Object() {Args})
+        Pump(100)
     End Sub
 
-    ' Each action is followed by a tenth of a second of the message loop, as a person's pace:
-    ' Mono's SoundPlayer frees twice when one sound is started again while it is starting.
     Protected Shared Sub Press(ByVal Target As Control, ByVal Down As Boolean)
         Raise(Target, If(Down, "OnMouseDown", "OnMouseUp"), New MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0))
-        Pump(100)
     End Sub
 
     Protected Shared Sub Click(ByVal Item As MenuItem)
@@ -115,7 +115,6 @@ Public MustInherit Class Harness
 
     Protected Shared Sub Key(ByVal Target As Control, ByVal Code As Keys)
         Raise(Target, "OnKeyDown", New KeyEventArgs(Code))
-        Pump(100)
     End Sub
 
     ''' <summary>Runs Action on the form of type T once a modal ShowDialog has shown it.</summary>
