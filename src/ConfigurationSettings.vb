@@ -215,29 +215,36 @@ Public Class ConfigurationSettings
         Try
             ' CreateText overwrites any existing file.
             Dim sw As StreamWriter = File.CreateText(ConfigFile)
-            ' ClipperImage1 and ClipperImage2 are written through their getters, so the plain keys
-            ' hold the resolution-specific path. Key case does not matter on reload because
-            ' LoadConfig compares Key.ToLower.
+            ' ClipperImage1, ClipperImage2 and ShaverImage1 are written through their getters, so
+            ' the plain keys hold the resolution-specific path. Values are escaped for XML. Key case
+            ' does not matter on reload because LoadConfig compares Key.ToLower.
             configxml = "<?xml version=""1.0"" encoding=""utf-8"" ?>" & _
                 "<configuration>" & _
                 "   <appSettings>" & _
-                "       <add key=""Version"" value=""" & Version & """ />" & _
+                "       <add key=""Version"" value=""" & Security.SecurityElement.Escape(Version) & """ />" & _
                 "       <add key=""VibratePin"" value=""" & VibratePin & """ />" & _
                 "       <add key=""Vibrate"" value=""" & Vibrate & """ />" & _
                 "       <add key=""Mode"" value=""" & Mode & """ />" & _
-                "       <add key=""SoundCut"" value=""" & SoundCut & """ />" & _
-                "       <add key=""SoundNoCut"" value=""" & SoundNoCut & """ />" & _
-                "       <add key=""soundSwitch"" value=""" & SoundSwitch & """ />" & _
+                "       <add key=""SoundCut"" value=""" & Security.SecurityElement.Escape(SoundCut) & """ />" & _
+                "       <add key=""SoundNoCut"" value=""" & Security.SecurityElement.Escape(SoundNoCut) & """ />" & _
+                "       <add key=""soundSwitch"" value=""" & Security.SecurityElement.Escape(SoundSwitch) & """ />" & _
                 "       <add key=""TiltThresholdX"" value=""" & TiltThresholdX & """ />" & _
                 "       <add key=""TiltThresholdY"" value=""" & TiltThresholdY & """ />" & _
                 "       <add key=""TiltThresholdZ"" value=""" & TiltThresholdZ & """ />" & _
-                "       <add key=""ClipperImage1"" value=""" & ClipperImage1 & """ />" & _
-                "       <add key=""ClipperImage2"" value=""" & ClipperImage2 & """ />" & _
-                "       <add key=""ClipperImage1qvga"" value=""" & ClipperImage1QVGA & """ />" & _
-                "       <add key=""ClipperImage2qvga"" value=""" & ClipperImage2QVGA & """ />" & _
-                "       <add key=""ClipperImage1vga"" value=""" & ClipperImage1VGA & """ />" & _
-                "       <add key=""ClipperImage2vga"" value=""" & ClipperImage2VGA & """ />" & _
-                "   </appSettings>" & _
+                "       <add key=""ClipperImage1"" value=""" & Security.SecurityElement.Escape(ClipperImage1) & """ />" & _
+                "       <add key=""ClipperImage2"" value=""" & Security.SecurityElement.Escape(ClipperImage2) & """ />" & _
+                "       <add key=""ClipperImage1qvga"" value=""" & Security.SecurityElement.Escape(ClipperImage1QVGA) & """ />" & _
+                "       <add key=""ClipperImage2qvga"" value=""" & Security.SecurityElement.Escape(ClipperImage2QVGA) & """ />" & _
+                "       <add key=""ClipperImage1vga"" value=""" & Security.SecurityElement.Escape(ClipperImage1VGA) & """ />" & _
+                "       <add key=""ClipperImage2vga"" value=""" & Security.SecurityElement.Escape(ClipperImage2VGA) & """ />" & _
+                "       <add key=""ShaverImage1"" value=""" & Security.SecurityElement.Escape(ShaverImage1) & """ />" & _
+                "       <add key=""ShaverImage1qvga"" value=""" & Security.SecurityElement.Escape(ShaverImage1QVGA) & """ />" & _
+                "       <add key=""ShaverImage1vga"" value=""" & Security.SecurityElement.Escape(ShaverImage1VGA) & """ />"
+            ' Stored control texts, under their FormName.ItemName keys, are written as well.
+            For Each Key As String In AppSettings.AllKeys
+                If Key.Contains(".") Then configxml &= "       <add key=""" & Security.SecurityElement.Escape(Key) & """ value=""" & Security.SecurityElement.Escape(AppSettings(Key)) & """ />"
+            Next
+            configxml &= "   </appSettings>" & _
                 "</configuration>"
 
             sw.Write(configxml)
@@ -261,10 +268,13 @@ Public Class ConfigurationSettings
 
         Try
 
-            ' An exception here skips every reset that follows it, leaving those fields unchanged.
-            If (File.Exists(GetConfigFile)) Then
-                File.Delete(GetConfigFile)
-            End If
+            ' A file that cannot be deleted does not stop the resets that follow.
+            Try
+                If (File.Exists(GetConfigFile)) Then
+                    File.Delete(GetConfigFile)
+                End If
+            Catch
+            End Try
             ' Clearing also drops stored control texts, so SetItemText records the controls'
             ' current text again.
             AppSettings.Clear()
@@ -334,15 +344,15 @@ Public Class ConfigurationSettings
                 Resolution = "VGA"
             End If
 
+            ' Each load starts a fresh collection, even when the file cannot be read. Entries added
+            ' by GetValue or SetItemText since the last load are dropped.
+            AppSettings = New NameValueCollection
+
             ' On first run the file is written from the in-memory defaults, so Doc.Load always has
             ' a file to read.
             If (Not File.Exists(ConfigFile)) Then
                 Save(ConfigFile)
             End If
-
-            ' Each load starts a fresh collection, even when the file cannot be read. Entries added
-            ' by GetValue or SetItemText since the last load are dropped.
-            AppSettings = New NameValueCollection
 
             Doc = New System.Xml.XmlDocument()
             ' With no resolver, Load does not fetch external DTDs or entities.
@@ -355,9 +365,10 @@ Public Class ConfigurationSettings
             For Each NodeIndex In NodeList
                 For Each NodeChildIndex In NodeIndex.ChildNodes
 
-                    ' Every child of appSettings must be an element with both key and value
-                    ' attributes. Otherwise the failure reaches the outer Catch, which deletes the
-                    ' whole config file.
+                    ' Comments are skipped. Every element child of appSettings must have both key
+                    ' and value attributes. Otherwise the failure reaches the outer Catch, which
+                    ' writes the file again from the values in memory.
+                    If NodeChildIndex.NodeType <> System.Xml.XmlNodeType.Element Then Continue For
                     Key = NodeChildIndex.Attributes("key").Value
                     Value = NodeChildIndex.Attributes("value").Value
                     ' A repeated key is appended rather than replaced, so AppSettings then returns
@@ -443,7 +454,7 @@ Public Class ConfigurationSettings
     End Sub
 
     ''' <summary>
-    ''' The default is stored in memory only. Save does not write it.
+    ''' The default is stored in memory only. Save writes it only under a FormName.ItemName key.
     ''' </summary>
     Public Shared Function GetValue(ByVal Key As String, ByVal [Default] As String) As String
         If AppSettings(Key) Is Nothing Then

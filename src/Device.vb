@@ -219,10 +219,11 @@ Public Class Device
         timer_Vibrate.Change(Timeout.Infinite, Timeout.Infinite)
 
         Dim xxx As New LED
-        Dim LEDNo As Integer = 1
+        Dim LEDNo As Integer = VibratePin
         ' Clearing timer_Vibrate lets the next Vibrate call start a new sequence.
         If VibrateCount <= 0 Then
             xxx.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
+            timer_Vibrate.Dispose()
             timer_Vibrate = Nothing
             Exit Sub
         End If

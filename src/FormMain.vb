@@ -256,17 +256,19 @@ Public Class FormMain
 
     ''' <summary>
     ''' Runs on a thread-pool thread every 50 ms while running. The timer is stopped on entry and
-    ''' re-armed in Finally, so ticks never overlap. Every Exit Sub below still passes through
+    ''' re-armed in Finally, so ticks never overlap. Every Exit Sub inside Try still passes through
     ''' Finally.
     ''' </summary>
     Friend Sub OnTimedEvent(ByVal state As Object)
         ' Guards against re-entry if a second tick arrives before the timer has been stopped.
         Static Dim CallBackProcessing As Boolean = False
         If (MyGSensor Is Nothing) Then Exit Sub
+        ' Checked before Try, so a tick that arrives early leaves the guard and the timer to the
+        ' tick still running.
+        If (CallBackProcessing) Then Exit Sub
         Try
 
 
-            If (CallBackProcessing) Then Exit Sub
             CallBackProcessing = True
             ' StopClippers polls this flag to wait for an in-flight tick to finish.
             MyTimerRunning = True
@@ -366,9 +368,10 @@ Public Class FormMain
         Dim gr As System.Drawing.Graphics
         Dim rc As System.Drawing.Rectangle
 
-        ' The offscreen bitmap is created once, on the first paint, and its first paint copies the
-        ' whole image rectangle.
-        If m_bmpOffscreen Is Nothing Then
+        ' The offscreen bitmap is created on the first paint, and again when the client area
+        ' changes size, and its first paint copies the whole image rectangle.
+        If m_bmpOffscreen Is Nothing OrElse m_bmpOffscreen.Size <> Me.ClientSize Then
+            If m_bmpOffscreen IsNot Nothing Then m_bmpOffscreen.Dispose()
             m_bmpOffscreen = New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height, Drawing.Imaging.PixelFormat.Format24bppRgb)
             gr = Graphics.FromImage(m_bmpOffscreen)
             gr.Clear(Me.BackColor)
@@ -396,6 +399,7 @@ Public Class FormMain
 
         ' Copies only the invalidated part from the offscreen bitmap, avoiding flicker.
         e.Graphics.DrawImage(m_bmpOffscreen, rc.X, rc.Y, rc, GraphicsUnit.Pixel)
+        gr.Dispose()
         If Running Then
             AltImgToggle = Not AltImgToggle
         Else

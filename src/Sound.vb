@@ -51,6 +51,7 @@ Public Class Sound
         ' PlaySound returns; a later call replaces it.
         m_soundBytes = New [Byte](strmSound.Length - 1) {}
         strmSound.Read(m_soundBytes, 0, strmSound.Length)
+        strmSound.Close()
         [PlaySound](m_soundBytes, IntPtr.Zero, PlaySoundFlags.SND_ASYNC Or PlaySoundFlags.SND_MEMORY)
     End Sub
 

@@ -46,6 +46,19 @@ Public Class MainScreenTests
         Assert.That(WaitFor(Function() SoundLoop() = "nocut" And Not Vibrating()), "face up: no-cut loop, vibrator off")
     End Sub
 
+    <Test> Public Sub ATickThatComesWhileAnotherRunsLeavesItAlone()
+        Tilt(0)
+        StartMain()
+        Click(Main.mnuStartStop)
+        WaitFor(Function() CBool(GetField(Main, "MyTimerRunning")))
+        Threading.Thread.Sleep(200) ' the next tick now waits for the screen to be redrawn
+        Tilt(-9.8)
+
+        Main.OnTimedEvent(Nothing)
+        Main.OnTimedEvent(Nothing)
+        Assert.That(GetField(Main, "FaceUpMem"), [Is].False, "the second early tick read the sensor")
+    End Sub
+
     ''' <summary>Cutting needs a face-up reading first: below TiltThresholdZ - 4, and below -5 at most.</summary>
     <TestCase(1.0F, 9.8, False, TestName:="Started tilted: no cut")>
     <TestCase(3.0F, -0.5, False, TestName:="Above threshold - 4 is not face up")>

@@ -75,13 +75,20 @@ Public Class SettingsTests
         Assert.That(Seen, [Is].EqualTo({"GClippers Version 1.2", "True False"}))
     End Sub
 
-    <Test> Public Sub HandEditedValuesAreUsedAtTheNextStart()
-        WriteConfig("Mode", "1", "TiltThresholdZ", "3", "FormMain.mnuSettings", "Setup")
+    <Test> Public Sub HandEditedValuesAreUsedAtTheNextStartAndKeptBySettings()
+        WriteConfig("Mode", "1", "TiltThresholdZ", "3", "VibratePin", "2", "FormMain.mnuSettings", "Setup", "ShaverImage1qvga", "images\clipmoveqvga.jpg")
         StartMain()
 
-        Assert.That(Painted(), [Is].EqualTo(PictureColour("razorqvga.jpg")))
+        Assert.That(Painted(), [Is].EqualTo(PictureColour("clipmoveqvga.jpg")))
         Assert.That(ConfigurationSettings.TiltThresholdZ, [Is].EqualTo(3))
         Assert.That(Main.mnuSettings.Text, [Is].EqualTo("Setup"))
+
+        WhenShown(Of FormSettings)(Sub(Settings) Click(Settings.mnuClose))
+        Click(Main.mnuSettings)
+        Assert.That(WaitFor(Function() LedLog().EndsWith("LED 2 on LED 2 off")), "the tap pulses the vibrate pin")
+        Dim Written As New Xml.XmlDocument
+        Written.Load(ConfigFile)
+        Assert.That(Written.SelectSingleNode("//add[@key='ShaverImage1qvga']/@value").Value & " " & Written.SelectSingleNode("//add[@key='FormMain.mnuSettings']/@value").Value, [Is].EqualTo("images\clipmoveqvga.jpg Setup"))
     End Sub
 
     <Test> Public Sub ARelabelledStartItemStillStartsAndStops()
