@@ -57,6 +57,7 @@ Public Class MainScreenTests
         Main.OnTimedEvent(Nothing)
         Main.OnTimedEvent(Nothing)
         Assert.That(GetField(Main, "FaceUpMem"), [Is].False, "the second early tick read the sensor")
+        Pump(100) ' the waiting tick goes on, at a person's pace before the form closes
     End Sub
 
     ''' <summary>Cutting needs a face-up reading first: below TiltThresholdZ - 4, and below -5 at most.</summary>
