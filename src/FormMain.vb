@@ -22,7 +22,7 @@ Public Class FormMain
     Dim MyTimer As System.Threading.Timer = Nothing
     Private img1 As Image
     Private img2 As Image
-    Private appPath As String = System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetExecutingAssembly.Location)
+    Private appPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
     Dim StopFlag As Boolean = True
     Public Delegate Sub InvalidateDelegate(ByVal rc As System.Drawing.Rectangle)
     Dim objDelegate As InvalidateDelegate

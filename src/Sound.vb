@@ -16,7 +16,7 @@ Public Class Sound
 
 
     <DllImport("Coredll", EntryPoint:="PlaySound", SetLastError:=True)>
-  Public Shared Function [PlaySound](ByVal pszSound As [String], ByVal hMod As IntPtr, ByVal flags As Integer) As Boolean
+  Public Shared Function PlaySound(ByVal pszSound As String, ByVal hMod As IntPtr, ByVal flags As Integer) As Boolean
   End Function
 
     ''' <summary> PlaySound Win32 function </summary>
@@ -25,34 +25,34 @@ Public Class Sound
         ' SND_SYNC is zero, so this call blocks until playback ends; SND_NOWAIT returns at once if
         ' the device is busy.
         Dim fls As PlaySoundFlags = PlaySoundFlags.SND_SYNC Or PlaySoundFlags.SND_NOWAIT Or PlaySoundFlags.SND_FILENAME
-        [PlaySound](wavfile, IntPtr.Zero, fls)
+        PlaySound(wavfile, IntPtr.Zero, fls)
     End Sub
     Public Sub PlayWavFileAsync(ByVal wavfile As String)
         Dim fls As PlaySoundFlags = PlaySoundFlags.SND_ASYNC Or PlaySoundFlags.SND_NOWAIT Or PlaySoundFlags.SND_FILENAME
-        [PlaySound](wavfile, IntPtr.Zero, fls)
+        PlaySound(wavfile, IntPtr.Zero, fls)
     End Sub
 
     ''' <summary> PlaySound Win32 function to stop (wavfile = null) </summary>
     Public Sub PlayWavStop()
         ' A null sound with SND_PURGE stops playback.
-        [PlaySound](DirectCast(Nothing, String), IntPtr.Zero, PlaySoundFlags.SND_PURGE)
+        PlaySound(DirectCast(Nothing, String), IntPtr.Zero, PlaySoundFlags.SND_PURGE)
     End Sub
     ''' <summary>
     ''' Flags pass through unchanged, so callers must include SND_FILENAME for a path.
     ''' </summary>
     Public Sub PlayWavFileAsync(ByVal wavfile As String, ByVal Flags As PlaySoundFlags)
-        [PlaySound](wavfile, IntPtr.Zero, Flags)
+        PlaySound(wavfile, IntPtr.Zero, Flags)
     End Sub
-    Public Sub PlayWavEmbeddedRescAsync(ByVal rescName As [String])
+    Public Sub PlayWavEmbeddedRescAsync(ByVal rescName As String)
         ' embedded wave resource is played from memory
         ' useful if your afraid to forget the .WAV file
-        Dim strmSound As System.IO.Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream([String].Format("{0}.Resources.{1}", [GetType]().[Namespace], rescName))
+        Dim strmSound As System.IO.Stream = Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(String.Format("{0}.Resources.{1}", Me.GetType().Namespace, rescName))
         ' The buffer stays in a field because asynchronous memory playback keeps reading it after
         ' PlaySound returns; a later call replaces it.
-        m_soundBytes = New [Byte](strmSound.Length - 1) {}
+        m_soundBytes = New Byte(strmSound.Length - 1) {}
         strmSound.Read(m_soundBytes, 0, strmSound.Length)
         strmSound.Close()
-        [PlaySound](m_soundBytes, IntPtr.Zero, PlaySoundFlags.SND_ASYNC Or PlaySoundFlags.SND_MEMORY)
+        PlaySound(m_soundBytes, IntPtr.Zero, PlaySoundFlags.SND_ASYNC Or PlaySoundFlags.SND_MEMORY)
     End Sub
 
     Public Enum PlaySoundFlags As Integer
