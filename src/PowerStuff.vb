@@ -25,7 +25,7 @@ Public Class PowerStuff
     'threading functions needed to wait for the thread to die
     Public Declare Function WaitForSingleObject Lib "coredll.dll" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
 
-    Private Const PPN_UNATTENDEDMODE As Integer = CInt(&H3)
+    Private Const PPN_UNATTENDEDMODE As Integer = &H3
     Private Const WAIT_OBJECT_0 As Integer = 0
 
     <Flags()> _
@@ -150,7 +150,7 @@ Public Class PowerStuff
 
         ' There is an unmanaged API which advises the power manager to use
         ' a message queue to inform us of power events.
-        Dim success As Boolean = PowerPolicyNotify(PPN_UNATTENDEDMODE, CInt(-1))
+        PowerPolicyNotify(PPN_UNATTENDEDMODE, -1)
 
         'used to interupt the thread which is waiting for a power transition message
         m_evtQuit = CreateEvent(0, True, False, String.Empty)
@@ -176,17 +176,16 @@ Public Class PowerStuff
         On Error Resume Next
 
         ' Manual-reset event, so it stays set until the loop sees it.
-        EventModify(m_evtQuit, CInt(EventFlags.EVENT_SET))
+        EventModify(m_evtQuit, EventFlags.EVENT_SET)
 
         ' Undoes the -1 request made in Initialise.
-        PowerPolicyNotify(PPN_UNATTENDEDMODE, CInt(0))
+        PowerPolicyNotify(PPN_UNATTENDEDMODE, 0)
 
 
     End Sub
 
     Public Shared Function WakeUp() As Integer
-        ' &H10000 is PowerState.POWER_STATE_ON.
-        Return SetSystemPowerState(Nothing, &H10000, &H1000)
+        Return SetSystemPowerState(Nothing, PowerState.POWER_STATE_ON, PowerRequirement.POWER_FORCE)
     End Function
 
     'The work thread. Waits for a message to arrive, and if none do (timeout) then
