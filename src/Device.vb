@@ -10,12 +10,11 @@ Public Class Device
     ''' </summary>
     Friend Shared Sub VibrateOn()
         Dim ledStat As DevicePowerState
-        Dim res As Boolean
-        GetDevicePower("LED1:", 1, ledStat)
+        GetDevicePower("LED1:", POWER_NAME, ledStat)
         ' Higher DevicePowerState values mean less power, so this is true for D2 and below.
         ' Unspecified (-1), D0 and D1 are left as they are.
         If ledStat > DevicePowerState.D1 Then
-            res = SetDevicePower("LED1:", 1, DevicePowerState.D1) <> 0
+            SetDevicePower("LED1:", POWER_NAME, DevicePowerState.D1)
         End If
         Dim myLED As New LED
         myLED.SetLedStatus(VibratePin, LED.LEDStatus.ON)
@@ -185,10 +184,9 @@ Public Class Device
     ''' </summary>
     Friend Shared Sub Vibrate(ByVal RepeatCount As Integer, ByVal OnDurationMS As Integer, ByVal OffDurationMS As Integer)
         Dim ledStat As DevicePowerState
-        Dim res As Boolean
-        GetDevicePower("LED1:", 1, ledStat)
+        GetDevicePower("LED1:", POWER_NAME, ledStat)
         If ledStat > DevicePowerState.D1 Then
-            res = SetDevicePower("LED1:", 1, DevicePowerState.D1) <> 0
+            SetDevicePower("LED1:", POWER_NAME, DevicePowerState.D1)
         End If
         If (timer_Vibrate Is Nothing) Then
 
@@ -218,27 +216,27 @@ Public Class Device
         ' Stop timer until processing done.
         timer_Vibrate.Change(Timeout.Infinite, Timeout.Infinite)
 
-        Dim xxx As New LED
+        Dim myLED As New LED
         Dim LEDNo As Integer = VibratePin
         ' Clearing timer_Vibrate lets the next Vibrate call start a new sequence.
         If VibrateCount <= 0 Then
-            xxx.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
+            myLED.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
             timer_Vibrate.Dispose()
             timer_Vibrate = Nothing
             Exit Sub
         End If
         If MyTimerState = TimerState.VibrateOff Then
             MyTimerState = TimerState.VibrateOn
-            xxx.SetLedStatus(LEDNo, LED.LEDStatus.ON)
+            myLED.SetLedStatus(LEDNo, LED.LEDStatus.ON)
             VibrateCount -= 1
             ' Each phase is armed to fire exactly once, with no period.
             timer_Vibrate.Change(VibrateOnDurationMS, Timeout.Infinite)
         Else
-            xxx.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
+            myLED.SetLedStatus(LEDNo, LED.LEDStatus.OFF)
             MyTimerState = TimerState.VibrateOff
             timer_Vibrate.Change(VibrateOffDurationMS, Timeout.Infinite)
         End If
-        xxx = Nothing
+        myLED = Nothing
 
     End Sub
 

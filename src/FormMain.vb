@@ -340,11 +340,11 @@ Public Class FormMain
         Try
             ' Powers the sensor device up to D1 unless it is already in D0 or D1. Any failure
             ' returns False, and the tick then skips the reading.
-            Device.GetDevicePower("ECS1:", 1, PowerState)
+            Device.GetDevicePower("ECS1:", PowerStuff.PowerRequirement.POWER_NAME, PowerState)
 
             If (Not (PowerState = Device.DevicePowerState.D1) _
                 And Not (PowerState = Device.DevicePowerState.D0)) Then
-                Device.SetDevicePower("ECS1:", 1, Device.DevicePowerState.D1)
+                Device.SetDevicePower("ECS1:", PowerStuff.PowerRequirement.POWER_NAME, Device.DevicePowerState.D1)
             End If
 
             vector = MyGSensor.GetGVector()
