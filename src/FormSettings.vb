@@ -1,12 +1,12 @@
 Public Class FormSettings
-    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClose.Click
+    Private Sub mnuClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClose.Click
         SimulateButtonHaptics()
 		' Save before Close so the choices made on this screen persist.
 		ConfigurationSettings.Save()
         Me.Close()
     End Sub
 
-    Private Sub FormAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ConfigurationSettings.SetItemText(Me, SettingTextModeTitle)
         ConfigurationSettings.SetItemText(Me, SettingTextModeClippers)
         ConfigurationSettings.SetItemText(Me, SettingTextModeRazor)
@@ -34,7 +34,7 @@ Public Class FormSettings
 		Device.Vibrate(1, 15, 1)
     End Sub
 
-    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
+    Private Sub mnuAbout_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAbout.Click
         SimulateButtonHaptics()
         My.Forms.FormAbout.ShowDialog()
     End Sub
@@ -79,7 +79,7 @@ Public Class FormSettings
         End If
     End Sub
 
-    Private Sub VibrateOffPicButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateOffPicButton.MouseDown
+    Private Sub VibrateOffPicButton_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateOffPicButton.MouseDown
         ' The Tag value itself becomes the stored setting, so the tags must stay in step with what
         ' ConfigurationSettings expects.
         ConfigurationSettings.Vibrate = VibrateOffPicButton.Tag
@@ -87,13 +87,13 @@ Public Class FormSettings
         DoButtonImages()
     End Sub
 
-    Private Sub VibrateAlwaysPicButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateAlwaysPicButton.MouseDown
+    Private Sub VibrateAlwaysPicButton_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateAlwaysPicButton.MouseDown
         ConfigurationSettings.Vibrate = VibrateAlwaysPicButton.Tag
         SimulateButtonHaptics()
         DoButtonImages()
     End Sub
 
-    Private Sub VibrateOnTiltPicButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateOnTiltPicButton.MouseDown
+    Private Sub VibrateOnTiltPicButton_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles VibrateOnTiltPicButton.MouseDown
         ConfigurationSettings.Vibrate = VibrateOnTiltPicButton.Tag
         SimulateButtonHaptics()
         DoButtonImages()
