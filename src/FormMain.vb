@@ -65,7 +65,7 @@ Public Class FormMain
             ' never drawn.
             img1 = New Bitmap(FilePath.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
         End If
-        CalcImgeRects()
+        CalcImageRects()
         If (FullRedraw) Then
             PictureInvalidate(Me.ClientRectangle)
         End If
@@ -76,7 +76,7 @@ Public Class FormMain
     ''' Centres each picture in the client area. img2 stays Nothing in shaver mode until a clipper
     ''' picture has been loaded, and then shares img1's place.
     ''' </summary>
-    Private Sub CalcImgeRects()
+    Private Sub CalcImageRects()
         Img1Rect = New Rectangle((Me.ClientSize.Width - img1.Width) \ 2, (Me.ClientSize.Height - img1.Height) \ 2, img1.Width, img1.Height)
         Img2Rect = Img1Rect
         If img2 IsNot Nothing Then
@@ -261,7 +261,7 @@ Public Class FormMain
     ''' </summary>
     Friend Sub OnTimedEvent(ByVal state As Object)
         ' Guards against re-entry if a second tick arrives before the timer has been stopped.
-        Static Dim CallBackProcessing As Boolean = False
+        Static CallBackProcessing As Boolean = False
         If (MyGSensor Is Nothing) Then Exit Sub
         ' Checked before Try, so a tick that arrives early leaves the guard and the timer to the
         ' tick still running.
@@ -304,9 +304,9 @@ Public Class FormMain
             ' The idle threshold sits 4 below the cutting threshold, so readings near one edge do
             ' not flicker between states. For example, a threshold of 3 returns to idle below -1.
             ' A threshold of -2 gives -6, which is clamped to -5.
-            Dim TempThreshold As Single = ConfigurationSettings.TiltThresholdZ - 4
-            If (TempThreshold <= -5) Then TempThreshold = -5
-            If (mGVector.Z < TempThreshold) Then
+            Dim IdleThreshold As Single = ConfigurationSettings.TiltThresholdZ - 4
+            If (IdleThreshold <= -5) Then IdleThreshold = -5
+            If (mGVector.Z < IdleThreshold) Then
                 FaceDownMem = False
                 If (FaceUpMem = False) Then
                     FaceUpMem = True
