@@ -31,8 +31,8 @@ Public Class ConfigurationSettings
         End Get
         Set(ByVal value As Integer)
             ' Values outside 0..1 fall back to clippers mode.
-            If value < 0 Or value > 1 Then
-                value = 0
+            If value < Modes.Clipper Or value > Modes.Shaver Then
+                value = Modes.Clipper
             End If
             mMode = value
         End Set
@@ -181,15 +181,15 @@ Public Class ConfigurationSettings
         End Set
     End Property
 
-    Private Shared mVibrate As Integer = 1
+    Private Shared mVibrate As Integer = Vibrates.Follow
     Public Shared Property Vibrate() As Integer
         Get
             Return mVibrate
         End Get
         Set(ByVal value As Integer)
-            ' Values outside 0..2 fall back to 1.
-            If value < 0 Or value > 2 Then
-                value = 1
+            ' Values outside 0..2 fall back to Follow.
+            If value < Vibrates.Disabled Or value > Vibrates.Inverse Then
+                value = Vibrates.Follow
             End If
             mVibrate = value
         End Set
@@ -293,9 +293,9 @@ Public Class ConfigurationSettings
             mSoundNoCut = "audio\nocutloop.wav"
             mSoundCut = "audio\cutloop.wav"
 
-            mMode = 0
+            mMode = Modes.Clipper
 
-            mVibrate = 1
+            mVibrate = Vibrates.Follow
             mVibratePin = 1
 
             mTiltThresholdX = 1
@@ -468,7 +468,7 @@ Public Class ConfigurationSettings
 
         ' The key is "FormName.ItemName", with "Alt" appended for the alternate text. Renaming the
         ' form or the item orphans any stored text.
-        Dim KeyName As String = OwnerForm.Name.ToString & "." & MenuItemName
+        Dim KeyName As String = OwnerForm.Name & "." & MenuItemName
         If AltText Then KeyName = KeyName & "Alt"
         ' The first call records the control's own text. A value loaded from the file replaces the
         ' control's text.
